@@ -1,0 +1,86 @@
+using WeldaLio.Bo;
+using WeldaLio.Bo.Core;
+using WeldaLio.Bo.Core.Request;
+using WeldaLio.Bo.Core.Response;
+using System;
+using System.Collections.Generic;
+using System.Text;
+
+internal sealed class RemoteServicesClient
+{
+	private readonly PlatformType platform;
+
+	private readonly ProxySettings proxySettings;
+
+	public RemoteServicesClient(PlatformType platform, ProxySettings proxySettings)
+	{
+		this.platform = platform;
+		this.proxySettings = proxySettings;
+	}
+
+	public bool FetchRemoteServices(string[] serverUrls, RsaPublicKey serverPublicKey, SymmetricKey storageKey, Guid productId)
+	{
+		RsaKey rsaKey = global::WeldaLio.Services.Encryption.RsaService.CreateRsaKey();
+		RsaPublicKey clientRsaPublicKey = rsaKey.ToPublicKey();
+		RequestBase requestBase = new RequestBase
+		{
+			ClientRsaPublicKey = clientRsaPublicKey
+		};
+		SymmetricCipher symmetricCipher = new SymmetricCipher();
+		SymmetricKey symmetricKey = symmetricCipher.aed();
+		byte[] array = MessageCodec2.SerializeRequest(RequestType.GetRemoteServices, requestBase, symmetricKey);
+		byte[] array2 = SymmetricKeyCodec.EncryptKeyWithRsa(symmetricKey, serverPublicKey);
+		byte[] array3 = MessageCodec.EncodeWithGuid(RequestType.GetRemoteServices, array2, array, productId);
+		byte[] array4 = null;
+		foreach (string url in serverUrls)
+		{
+			if (this.TrySend(url, array3, out array4))
+			{
+				break;
+			}
+		}
+		if (array4 == null)
+		{
+			return false;
+		}
+		byte[] keyData;
+		byte[] payload;
+		if (!MessageCodec.TryDecode(RequestType.GetRemoteServices, array4, out keyData, out payload))
+		{
+			return false;
+		}
+		object obj;
+		if (!SymmetricKeyCodec.DecryptKeyWithRsa(keyData, rsaKey, out obj))
+		{
+			return false;
+		}
+		SymmetricKey symmetricKey2 = (SymmetricKey)obj;
+		object obj2;
+		if (!MessageCodec2.TryDeserializeResponse(RequestType.GetRemoteServices, payload, symmetricKey2, out obj2))
+		{
+			return false;
+		}
+		RemoteServicesResponse remoteServicesResponse = (RemoteServicesResponse)obj2;
+		LicenseConnectionStore connectionStore = new LicenseConnectionStore(this.platform, productId);
+		return connectionStore.SaveConnections(storageKey, remoteServicesResponse.RemoteServices);
+	}
+
+	private bool TrySend(string url, byte[] message, out byte[] response)
+	{
+		response = null;
+		HttpTransport transport = new HttpTransport(this.proxySettings);
+		transport.kd(url);
+		List<KeyValuePair<string, string>> list = new List<KeyValuePair<string, string>>();
+		list.Add(new KeyValuePair<string, string>(RequestType.GetRemoteServices.ToString(), Convert.ToBase64String(message)));
+		if (!transport.kf(list, StringResolver.GetString(-962476412)))
+		{
+			return false;
+		}
+		Encoding encoding;
+		if (!transport.kg(65536, out response, out encoding))
+		{
+			return false;
+		}
+		return true;
+	}
+}
