@@ -485,8 +485,6 @@ Public Class clsPrisaVel
                                         .Items(.Items.Count - 1).StateImageIndex = Math.Abs(CInt(rstRecordset.Fields(StateField).Value <> ""))
                                 End Select
                             End If
-                        Else
-                            .Items(.Items.Count - 1).StateImageIndex = rstRecordset.Fields(StateField).Value
                         End If
                         rstRecordset.MoveNext()
                     Loop
@@ -734,7 +732,7 @@ Public Class clsPrisaVel
         If Right(InputString, 1) <> "/" Then
             InputString &= "/"
         End If
-        Return Right(InputString, Len(InputString) - 1)
+        Return Left(InputString, Len(InputString) - 1)
     End Function
     Public Function ToBase64(data As Byte()) As String
         Try
