@@ -7,22 +7,22 @@ using System.Collections.Generic;
 /// </summary>
 internal static class ByteSearch
 {
-	private static int SumGaps(IEnumerable<PatternByte> pattern)
+	private static int SumGaps(IEnumerable<ChecksumEntry> pattern)
 	{
 		int total = 0;
-		foreach (PatternByte element in pattern)
+		foreach (ChecksumEntry element in pattern)
 		{
-			total += element.GetGap();
+			total += element.GetChecksumLength();
 		}
 		return total;
 	}
 
-	private static PatternByte[] CreatePattern(byte[] values, int gap)
+	private static ChecksumEntry[] CreatePattern(byte[] values, int gap)
 	{
-		PatternByte[] pattern = new PatternByte[values.Length];
+		ChecksumEntry[] pattern = new ChecksumEntry[values.Length];
 		for (int index = 0; index < values.Length; index++)
 		{
-			pattern[index] = new PatternByte(values[index], gap);
+			pattern[index] = new ChecksumEntry(values[index], gap);
 		}
 		return pattern;
 	}
@@ -54,7 +54,7 @@ internal static class ByteSearch
 	/// 2, they are checked at p, p+3 and p+6, so data needs at least 3 + 6 = 9 bytes. Candidates
 	/// advance by one byte after each mismatch.
 	/// </summary>
-	public static int FindPattern(byte[] data, PatternByte[] pattern)
+	public static int FindPattern(byte[] data, ChecksumEntry[] pattern)
 	{
 		int position;
 		int index;
@@ -68,7 +68,7 @@ internal static class ByteSearch
 		position = 0;
 		for (;;)
 		{
-			position = FindSequence(position, data, pattern[0].GetValue());
+			position = FindSequence(position, data, pattern[0].GetChecksumByte());
 			if (position < 0)
 			{
 				return -1;
@@ -82,9 +82,9 @@ internal static class ByteSearch
 				offset = 0;
 				for (previous = 0; previous < index; previous++)
 				{
-					offset += pattern[previous].GetGap();
+					offset += pattern[previous].GetChecksumLength();
 				}
-				if (data[position + index + offset] != pattern[index].GetValue())
+				if (data[position + index + offset] != pattern[index].GetChecksumByte())
 				{
 					break;
 				}
@@ -160,12 +160,12 @@ internal static class ByteSearch
 	/// The first eight elements get a gap of 7 and later ones a gap of 8. For example, element 8
 	/// lands at 8 + 8*7 = 64 bytes after the first.
 	/// </summary>
-	public static PatternByte[] BuildBitPattern(byte[] values)
+	public static ChecksumEntry[] BuildBitPattern(byte[] values)
 	{
-		PatternByte[] pattern = new PatternByte[values.Length];
+		ChecksumEntry[] pattern = new ChecksumEntry[values.Length];
 		for (int index = 0; index < values.Length; index++)
 		{
-			pattern[index] = new PatternByte(values[index], (index < 8) ? 7 : 8);
+			pattern[index] = new ChecksumEntry(values[index], (index < 8) ? 7 : 8);
 		}
 		return pattern;
 	}

@@ -5,7 +5,7 @@ using System.Collections.Generic;
 using System.Security.Policy;
 using System.Windows.Forms;
 using System.Globalization;
-using AlmelixLibraryNetClient.Bo;
+using WeldaLio.Bo.Core.Local;
 
 /// <summary>
 /// Static facade over one lazily loaded licensing library. All state is process-wide, and the query
@@ -25,9 +25,9 @@ internal sealed class LicenseGuard
 	public static string[] GetEndpoints()
 	{
 		string[] endpoints = new string[3];
-		endpoints[0] = StringLookup.Get(286484741);
-		endpoints[1] = StringLookup.Get(286484962);
-		endpoints[2] = StringLookup.Get(286484929);
+		endpoints[0] = StringResolver.GetString(286484741);
+		endpoints[1] = StringResolver.GetString(286484962);
+		endpoints[2] = StringResolver.GetString(286484929);
 		return endpoints;
 	}
 
@@ -52,11 +52,11 @@ internal sealed class LicenseGuard
 		KeyMaterial material = new KeyMaterial();
 		// The same key and IV also decrypt the expected library hash in VerifyLibrary, so both
 		// values must stay paired with the data they protect.
-		material.SetKey(Convert.FromBase64String(ConfigStrings.GetKey()));
-		material.SetIV(Convert.FromBase64String(ConfigStrings.GetIV()));
+		material.SetKey(Convert.FromBase64String(AppConstants.settingsKey));
+		material.SetIV(Convert.FromBase64String(AppConstants.ConfigKeys.firstKey));
 		keys = material;
 		cipher = new AesCipher(keys);
-		fileName = cipher.DecryptString(ConfigStrings.GetLibraryName());
+		fileName = cipher.DecryptString(AppConstants.ConfigKeys.secondKey);
 		return fileName;
 	}
 
@@ -117,7 +117,7 @@ internal sealed class LicenseGuard
 			return;
 		}
 		string path = System.IO.Path.Combine(AppPaths.GetBaseDirectory(), fileName);
-		client = new LicenseClient(path, StringLookup.Get(286484910));
+		client = new LicenseClient(path, StringResolver.GetString(286484910));
 		// A failed load ends the process rather than leaving a half-initialised client behind.
 		if (!client.Load())
 		{
@@ -127,7 +127,7 @@ internal sealed class LicenseGuard
 		// Hash verification runs in parallel with the library's own start call below, not before
 		// it.
 		StartVerifyThread();
-		client.Invoke(StringLookup.Get(286484876));
+		client.Invoke(StringResolver.GetString(286484876));
 	}
 
 	/// <summary>
@@ -164,7 +164,7 @@ internal sealed class LicenseGuard
 	{
 		List<ManifestEntry> entries;
 		string[] parts;
-		byte[] manifestBytes = Convert.FromBase64String(ConfigStrings.GetManifest());
+		byte[] manifestBytes = Convert.FromBase64String(AppConstants.ConfigKeys.thirdKey);
 		string manifestText = System.Text.Encoding.Default.GetString(manifestBytes);
 		string manifest = manifestText;
         char[] entrySeparators = new char[1];
@@ -205,7 +205,7 @@ internal sealed class LicenseGuard
 		{
 			// Names that contain the lookup string after their first character are skipped in the
 			// existence pass only. A match at index 0 or no match still gets checked.
-			if (entry.GetFileName().IndexOf(StringLookup.Get(286484601), System.StringComparison.InvariantCultureIgnoreCase) <= 0)
+			if (entry.GetFileName().IndexOf(StringResolver.GetString(286484601), System.StringComparison.InvariantCultureIgnoreCase) <= 0)
 			{
                 string path = System.IO.Path.Combine(AppPaths.GetBaseDirectory(), entry.GetFileName());
 				if (!System.IO.File.Exists(path))
@@ -216,7 +216,7 @@ internal sealed class LicenseGuard
 		}
 		if (problems.Length > 0)
 		{
-			problems.Insert(0, StringLookup.Get(286484585) + Environment.NewLine);
+			problems.Insert(0, StringResolver.GetString(286484585) + Environment.NewLine);
 			System.Windows.Forms.MessageBox.Show(problems.ToString());
 			Environment.Exit(0);
 		}
@@ -235,7 +235,7 @@ internal sealed class LicenseGuard
 		}
 		if (problems.Length > 0)
 		{
-			problems.Insert(0, StringLookup.Get(286484562) + Environment.NewLine);
+			problems.Insert(0, StringResolver.GetString(286484562) + Environment.NewLine);
 			System.Windows.Forms.MessageBox.Show(problems.ToString());
 			Environment.Exit(0);
 		}
@@ -251,24 +251,24 @@ internal sealed class LicenseGuard
 		{
 			return;
 		}
-		if (!LicenseVerifier.Verify(ConfigStrings.GetVerificationData()))
+		if (!LicenseChecker.VerifyCallingAssembly(Convert.FromBase64String(AppConstants.ConfigKeys.fourthKey)))
 		{
 			Environment.Exit(0);
 			return;
 		}
 		KeyMaterial material = new KeyMaterial();
-		material.SetKey(Convert.FromBase64String(ConfigStrings.GetKey()));
-		material.SetIV(Convert.FromBase64String(ConfigStrings.GetIV()));
+		material.SetKey(Convert.FromBase64String(AppConstants.settingsKey));
+		material.SetIV(Convert.FromBase64String(AppConstants.ConfigKeys.firstKey));
 		KeyMaterial keys = material;
 		try
 		{
 			AesCipher cipher = new AesCipher(keys);
-			byte[] expectedHash = cipher.Decrypt(Convert.FromBase64String(ConfigStrings.GetLibraryHash()));
+			byte[] expectedHash = cipher.Decrypt(Convert.FromBase64String(AppConstants.ConfigKeys.fifthKey));
 			string path = System.IO.Path.Combine(AppPaths.GetBaseDirectory(), GetLibraryFileName());
 			byte[] actualHash = ComputeFileHash(path);
 			// ComputeFileHash returns null for a missing file, and that null reaches the
 			// comparison here.
-			if (!ArrayComparer.AreEqual<byte>(expectedHash, actualHash))
+			if (!ArrayEqualityHelper.ArraysEqual<byte>(expectedHash, actualHash))
 			{
 				Environment.Exit(0);
 			}
@@ -285,7 +285,7 @@ internal sealed class LicenseGuard
 		{
 			return false;
 		}
-		return (bool)client.Invoke(StringLookup.Get(286484504));
+		return (bool)client.Invoke(StringResolver.GetString(286484504));
 	}
 
 	/// <summary>
@@ -302,7 +302,7 @@ internal sealed class LicenseGuard
             path = System.IO.Path.Combine(AppPaths.GetBaseDirectory(), entry.GetFileName());
 			if (System.IO.File.Exists(path))
 			{
-				url = path + StringLookup.Get(286484731);
+				url = path + StringResolver.GetString(286484731);
 				Zone zone = Zone.CreateFromUrl(url);
 				if (zone.SecurityZone != System.Security.SecurityZone.MyComputer)
 				{
@@ -358,7 +358,7 @@ internal sealed class LicenseGuard
 			report.GetHash()
 		};
 		arguments = values;
-		client.Invoke(StringLookup.Get(286484704), arguments);
+		client.Invoke(StringResolver.GetString(286484704), arguments);
 	}
 
 	/// <summary>
@@ -377,7 +377,7 @@ internal sealed class LicenseGuard
 		{
 			return;
 		}
-		client.Invoke(StringLookup.Get(286484689));
+		client.Invoke(StringResolver.GetString(286484689));
 	}
 
 	/// <summary>
@@ -389,7 +389,7 @@ internal sealed class LicenseGuard
 		{
 			return false;
 		}
-		return (bool)client.Invoke(StringLookup.Get(286484673));
+		return (bool)client.Invoke(StringResolver.GetString(286484673));
 	}
 
 	/// <summary>
@@ -426,7 +426,7 @@ internal sealed class LicenseGuard
 			return false;
 		}
 		WaitUntilReady();
-		return (bool)client.Invoke(StringLookup.Get(286484661));
+		return (bool)client.Invoke(StringResolver.GetString(286484661));
 	}
 
 	/// <summary>
@@ -435,7 +435,7 @@ internal sealed class LicenseGuard
 	/// </summary>
 	public static bool IsEnvironmentAllowed()
 	{
-		if (ConfigStrings.GetLibraryName().IndexOf(StringLookup.Get(286484639), StringComparison.InvariantCulture) > 0)
+		if (AppConstants.ConfigKeys.secondKey.IndexOf(StringResolver.GetString(286484639), StringComparison.InvariantCulture) > 0)
 		{
 			return false;
 		}
@@ -449,7 +449,7 @@ internal sealed class LicenseGuard
 			return false;
 		}
 		WaitUntilReady();
-		return (bool)client.Invoke(StringLookup.Get(286484618));
+		return (bool)client.Invoke(StringResolver.GetString(286484618));
 	}
 
 	public static bool IsExpired()
@@ -459,7 +459,7 @@ internal sealed class LicenseGuard
 			return false;
 		}
 		WaitUntilReady();
-		return (bool)client.Invoke(StringLookup.Get(286486391));
+		return (bool)client.Invoke(StringResolver.GetString(286486391));
 	}
 
 	public static bool IsOffline()
@@ -469,7 +469,7 @@ internal sealed class LicenseGuard
 			return false;
 		}
 		WaitUntilReady();
-		return (bool)client.Invoke(StringLookup.Get(286486364));
+		return (bool)client.Invoke(StringResolver.GetString(286486364));
 	}
 
 	public static int GetSetting(SettingKey key)
@@ -479,7 +479,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486341), (int)key);
+		return (int)client.Invoke(StringResolver.GetString(286486341), (int)key);
 	}
 
 	public static int GetLicenseCount()
@@ -489,7 +489,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486316));
+		return (int)client.Invoke(StringResolver.GetString(286486316));
 	}
 
 	public static int GetLimit(SettingKey key)
@@ -499,7 +499,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486292), (int)key);
+		return (int)client.Invoke(StringResolver.GetString(286486292), (int)key);
 	}
 
 	public static int GetUsageCount()
@@ -509,7 +509,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486515));
+		return (int)client.Invoke(StringResolver.GetString(286486515));
 	}
 
 	public static int GetMaxUsers()
@@ -519,7 +519,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486495));
+		return (int)client.Invoke(StringResolver.GetString(286486495));
 	}
 
 	public static int GetRemainingDays()
@@ -529,7 +529,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486459));
+		return (int)client.Invoke(StringResolver.GetString(286486459));
 	}
 
 	public static bool HasSupport()
@@ -539,7 +539,7 @@ internal sealed class LicenseGuard
 			return false;
 		}
 		WaitUntilReady();
-		return (bool)client.Invoke(StringLookup.Get(286486427));
+		return (bool)client.Invoke(StringResolver.GetString(286486427));
 	}
 
 	public static string GetProductName()
@@ -549,7 +549,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286486414));
+		return (string)client.Invoke(StringResolver.GetString(286486414));
 	}
 
 	public static string GetProductVersion()
@@ -559,7 +559,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286486125));
+		return (string)client.Invoke(StringResolver.GetString(286486125));
 	}
 
 	public static int GetEditionId()
@@ -569,7 +569,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486097));
+		return (int)client.Invoke(StringResolver.GetString(286486097));
 	}
 
 	public static string GetCustomerName()
@@ -579,7 +579,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286486084));
+		return (string)client.Invoke(StringResolver.GetString(286486084));
 	}
 
 	public static int GetSeats()
@@ -589,7 +589,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486051));
+		return (int)client.Invoke(StringResolver.GetString(286486051));
 	}
 
 	public static int GetPriority()
@@ -599,7 +599,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486023));
+		return (int)client.Invoke(StringResolver.GetString(286486023));
 	}
 
 	public static int GetBuildNumber()
@@ -609,7 +609,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486239));
+		return (int)client.Invoke(StringResolver.GetString(286486239));
 	}
 
 	public static int GetRegionCode()
@@ -619,7 +619,7 @@ internal sealed class LicenseGuard
 			return -1;
 		}
 		WaitUntilReady();
-		return (int)client.Invoke(StringLookup.Get(286486195));
+		return (int)client.Invoke(StringResolver.GetString(286486195));
 	}
 
 	public static string GetOwnerEmail()
@@ -629,7 +629,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286486155));
+		return (string)client.Invoke(StringResolver.GetString(286486155));
 	}
 
 	public static string GetSerialNumber()
@@ -639,7 +639,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286485864));
+		return (string)client.Invoke(StringResolver.GetString(286485864));
 	}
 
 	public static string GetActivationKey()
@@ -649,7 +649,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286485854));
+		return (string)client.Invoke(StringResolver.GetString(286485854));
 	}
 
 	public static string GetMachineId()
@@ -659,7 +659,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286485831));
+		return (string)client.Invoke(StringResolver.GetString(286485831));
 	}
 
 	public static LicenseType GetLicenseType()
@@ -669,7 +669,7 @@ internal sealed class LicenseGuard
 			return LicenseType.Unknown;
 		}
 		WaitUntilReady();
-		return (LicenseType)(int)client.Invoke(StringLookup.Get(286485802));
+		return (LicenseType)(int)client.Invoke(StringResolver.GetString(286485802));
 	}
 
 	public static ModuleState GetModuleStatus(string module)
@@ -679,7 +679,7 @@ internal sealed class LicenseGuard
 			return ModuleState.Unknown;
 		}
 		WaitUntilReady();
-		return (ModuleState)(int)client.Invoke(StringLookup.Get(286485779), module);
+		return (ModuleState)(int)client.Invoke(StringResolver.GetString(286485779), module);
 	}
 
 	public static PolicyResult GetPolicyResult(string policy, string value)
@@ -690,7 +690,7 @@ internal sealed class LicenseGuard
 		}
 		WaitUntilReady();
 		LicenseClient target = client;
-		string method = StringLookup.Get(286486008);
+		string method = StringResolver.GetString(286486008);
 		object[] arguments = new object[2]
 		{
 			policy,
@@ -706,7 +706,7 @@ internal sealed class LicenseGuard
 			return ErrorCode.Unknown;
 		}
 		WaitUntilReady();
-		return (ErrorCode)(int)client.Invoke(StringLookup.Get(286485985), code);
+		return (ErrorCode)(int)client.Invoke(StringResolver.GetString(286485985), code);
 	}
 
 	public static DateTime GetIssueDate()
@@ -716,7 +716,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485974));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485974));
 	}
 
 	public static DateTime GetExpiryDate()
@@ -726,7 +726,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485943));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485943));
 	}
 
 	public static DateTime GetLastCheckDate()
@@ -736,7 +736,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485910));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485910));
 	}
 
 	public static DateTime GetTrialStart()
@@ -746,7 +746,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485623));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485623));
 	}
 
 	public static DateTime GetTrialEnd()
@@ -756,7 +756,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485592));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485592));
 	}
 
 	public static DateTime GetActivationDate()
@@ -766,7 +766,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485561));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485561));
 	}
 
 	public static DateTime GetLastOnlineDate()
@@ -776,7 +776,7 @@ internal sealed class LicenseGuard
 			return DateTime.MinValue;
 		}
 		WaitUntilReady();
-		return (DateTime)client.Invoke(StringLookup.Get(286485537));
+		return (DateTime)client.Invoke(StringResolver.GetString(286485537));
 	}
 
 	public static string GetUpdateUrl()
@@ -786,7 +786,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286485518));
+		return (string)client.Invoke(StringResolver.GetString(286485518));
 	}
 
 	public static string GetSupportUrl()
@@ -796,7 +796,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286485721));
+		return (string)client.Invoke(StringResolver.GetString(286485721));
 	}
 
 	/// <summary>
@@ -810,7 +810,7 @@ internal sealed class LicenseGuard
 			return UpdateStatus.Unknown;
 		}
 		WaitForCheckThread();
-		return (UpdateStatus)(int)client.Invoke(StringLookup.Get(286485688));
+		return (UpdateStatus)(int)client.Invoke(StringResolver.GetString(286485688));
 	}
 
 	public static ConnectionState GetConnectionState()
@@ -820,7 +820,7 @@ internal sealed class LicenseGuard
 			return ConnectionState.Unknown;
 		}
 		WaitForCheckThread();
-		return (ConnectionState)(int)client.Invoke(StringLookup.Get(286485667));
+		return (ConnectionState)(int)client.Invoke(StringResolver.GetString(286485667));
 	}
 
 	public static void Refresh()
@@ -830,7 +830,7 @@ internal sealed class LicenseGuard
 			return;
 		}
 		WaitUntilReady();
-		client.Invoke(StringLookup.Get(286485642));
+		client.Invoke(StringResolver.GetString(286485642));
 	}
 
 	public static void Reset()
@@ -840,7 +840,7 @@ internal sealed class LicenseGuard
 			return;
 		}
 		WaitUntilReady();
-		client.Invoke(StringLookup.Get(286483319));
+		client.Invoke(StringResolver.GetString(286483319));
 	}
 
 	public static void Deactivate()
@@ -850,7 +850,7 @@ internal sealed class LicenseGuard
 			return;
 		}
 		WaitUntilReady();
-		client.Invoke(StringLookup.Get(286483282));
+		client.Invoke(StringResolver.GetString(286483282));
 	}
 
 	public static FeatureState GetFeatureState(string feature)
@@ -860,7 +860,7 @@ internal sealed class LicenseGuard
 			return FeatureState.Unknown;
 		}
 		WaitUntilReady();
-		return (FeatureState)(int)client.Invoke(StringLookup.Get(286483258), feature);
+		return (FeatureState)(int)client.Invoke(StringResolver.GetString(286483258), feature);
 	}
 
 	public static LicenseType GetFeatureLevel(string feature)
@@ -870,7 +870,7 @@ internal sealed class LicenseGuard
 			return LicenseType.Unknown;
 		}
 		WaitUntilReady();
-		return (LicenseType)(int)client.Invoke(StringLookup.Get(286483221), feature);
+		return (LicenseType)(int)client.Invoke(StringResolver.GetString(286483221), feature);
 	}
 
 	public static DeviceState ResolveDevice(string device, string value)
@@ -881,7 +881,7 @@ internal sealed class LicenseGuard
 		}
 		WaitUntilReady();
 		LicenseClient target = client;
-		string method = StringLookup.Get(286483434);
+		string method = StringResolver.GetString(286483434);
 		object[] arguments = new object[2]
 		{
 			device,
@@ -897,7 +897,7 @@ internal sealed class LicenseGuard
 			return ModuleState.Unknown;
 		}
 		WaitUntilReady();
-		return (ModuleState)(int)client.Invoke(StringLookup.Get(286483399), module);
+		return (ModuleState)(int)client.Invoke(StringResolver.GetString(286483399), module);
 	}
 
 	public static KeyStatus ValidateKey(string first, string second, string third)
@@ -908,7 +908,7 @@ internal sealed class LicenseGuard
 		}
 		WaitUntilReady();
 		LicenseClient target = client;
-		string method = StringLookup.Get(286483358);
+		string method = StringResolver.GetString(286483358);
 		object[] arguments = new object[3]
 		{
 			first,
@@ -925,7 +925,7 @@ internal sealed class LicenseGuard
 			return PolicyResult.Unknown;
 		}
 		WaitUntilReady();
-		return (PolicyResult)(int)client.Invoke(StringLookup.Get(286483060), policy);
+		return (PolicyResult)(int)client.Invoke(StringResolver.GetString(286483060), policy);
 	}
 
 	public static string GetStatusMessage()
@@ -935,7 +935,7 @@ internal sealed class LicenseGuard
 			return string.Empty;
 		}
 		WaitUntilReady();
-		return (string)client.Invoke(StringLookup.Get(286483016));
+		return (string)client.Invoke(StringResolver.GetString(286483016));
 	}
 
 	/// <summary>
@@ -952,7 +952,7 @@ internal sealed class LicenseGuard
 		}
 		WaitUntilReady();
 		object[] arguments = new object[2];
-		UpdateCheckResult result = (UpdateCheckResult)(int)client.Invoke(StringLookup.Get(286483007), arguments);
+		UpdateCheckResult result = (UpdateCheckResult)(int)client.Invoke(StringResolver.GetString(286483007), arguments);
 		string updatesXml = (string)arguments[0];
 		message = (string)arguments[1];
 		if (!string.IsNullOrEmpty(updatesXml))
