@@ -113,7 +113,7 @@ IESTARTPOINT:
 
             existingTabs = New TabControl
 
-            For Each current_page In tabOptions.TabPages
+            For Each current_page In tabOptions.TabPages.Cast(Of TabPage).ToArray()
                 existingTabs.TabPages.Add(current_page)
             Next current_page
             tabOptions.SuspendLayout()

@@ -70,7 +70,7 @@ Module modLorvoZa
                     ' every row is stored on its own with Store(True).
                     If Not bFirst Then
                         tblAggregate = tblMYOBtable.getParent
-                        tblAggregate._ConnectedDatabase = MYOBDB
+                        If Not IsNothing(tblAggregate) Then tblAggregate._ConnectedDatabase = MYOBDB
                         bFirst = True
                     End If
 
@@ -154,7 +154,7 @@ Module modLorvoZa
                                         bSaved = False
 
                                         iFailed += 1
-                                        AllWarnings &= tblMYOBtable.__LogErrors.ToString & vbCrLf
+                                        AllWarnings &= tblAggregate.__LogErrors.ToString & vbCrLf
                                     Else
                                         iSucceeded += 1
                                     End If
