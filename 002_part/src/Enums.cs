@@ -61,5 +61,6 @@ internal enum KeyStatus
 /// </summary>
 internal enum UpdateCheckResult
 {
-	CannotCheck
+	// The library's value for an update check that could not run.
+	CannotCheck = 1
 }

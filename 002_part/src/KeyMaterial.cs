@@ -1,7 +1,7 @@
 /// <summary>
 /// A plain holder for the key and IV. Arrays are stored by reference, not copied.
 /// </summary>
-public sealed class KeyMaterial
+public sealed partial class KeyMaterial
 {
 	private byte[] key;
 

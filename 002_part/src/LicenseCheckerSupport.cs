@@ -1,8 +1,7 @@
 using System;
-using System.IO;
 
-// What LicenseChecker (linked from 003_part) calls to check this assembly's own file: only the
-// members it calls, over this part's ByteSearch.
+// The byte helpers LicenseChecker calls to check an assembly's own file, over this part's
+// ByteSearch; the licensing library (003_part) compiles this file too.
 
 internal static class ByteSequenceReplacer
 {
@@ -31,19 +30,5 @@ internal static class ByteArrayHelper
 	{
 		Array.Resize(ref data, length);
 		return data;
-	}
-}
-
-internal static class CertificateFile
-{
-	public static bool TryReadBytes(string path, out byte[] data)
-	{
-		data = null;
-		if (!File.Exists(path))
-		{
-			return false;
-		}
-		data = File.ReadAllBytes(path);
-		return true;
 	}
 }

@@ -35,7 +35,7 @@ internal sealed class ActivationService
 
         // Заглушка для оффлайн версии, запрет запуска в другом компьтере
         PlatformBindingsProvider bindingManager = new PlatformBindingsProvider();
-        PlatformBindings currentServices = bindingManager.LoadPlatformBindings(_options.PlatformType);
+        PlatformBindings currentServices = bindingManager.GetCurrentBindings(_options.PlatformType);
         // The stub binds to the bindings of this computer, so a copied store does not match on
         // another machine.
         LocalActivation content = StubActivation(currentServices);
@@ -78,7 +78,7 @@ internal sealed class ActivationService
         ActivationRequest request = new ActivationRequest
         {
             ClientRsaPublicKey = null,
-            PlatformBindings = bindingManager.LoadPlatformBindings(_options.PlatformType)
+            PlatformBindings = bindingManager.GetCurrentBindings(_options.PlatformType)
         };
         RsaPublicKey serverPublicKey;
         RsaService.ImportKey(_options.RsaPublicKeyBlob, out serverPublicKey);
@@ -89,7 +89,7 @@ internal sealed class ActivationService
         object respObj;
         // Network, decryption or server failures all come back as null, with no code to tell them
         // apart.
-        if (!box.ExecuteApiMethod(RequestType.Activation, request, aesKey, serverPublicKey, _options.Version, out respObj))
+        if (!box.SendRequest(RequestType.Activation, request, aesKey, serverPublicKey, _options.Version, out respObj))
         {
             return null;
         }
@@ -146,7 +146,7 @@ internal sealed class ActivationService
 
         // Формирование запроса на сервер
         PlatformBindingsProvider bindingManager = new PlatformBindingsProvider();
-        PlatformBindings currentServices = bindingManager.LoadPlatformBindings(_options.PlatformType);
+        PlatformBindings currentServices = bindingManager.GetCurrentBindings(_options.PlatformType);
         ActivationRequest request = new ActivationRequest
         {
             ClientRsaPublicKey = public2Server,
@@ -157,7 +157,7 @@ internal sealed class ActivationService
         RsaService.ImportKey(_options.RsaPublicKeyBlob, out serverPublicKey);
         SymmetricKey localAesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
 
-        RsaKeyFile fileService = new RsaKeyFile(_options.PlatformType, _options.Version, FileNames.GetRsaKeyFile());
+        RsaKeyFile fileService = new RsaKeyFile(_options.PlatformType, _options.Version, FileNames.GetRsaKeyFileName());
         // The key file is encrypted with the product AES key and stored with the current bindings.
         // ProcessActivationResponse loads it against the bindings at that time, so a response
         // opened on changed hardware cannot be read.
@@ -166,7 +166,7 @@ internal sealed class ActivationService
         SymmetricCipher cryptAlg = new SymmetricCipher();
         // A one-off session key encrypts the request body; only its RSA-wrapped form travels in
         // the file.
-        SymmetricKey publicAesKey = cryptAlg.GenerateKey(); // АЕС-ключ для загальної криптографії
+        SymmetricKey publicAesKey = cryptAlg.GetRandomKey(); // АЕС-ключ для загальної криптографії
 
         // Зашифрование запроса алгоритмом AES
         byte[] data2EncryptionByAes = MessageCodec2.SerializeRequest(RequestType.Activation, request, publicAesKey);
@@ -198,12 +198,12 @@ internal sealed class ActivationService
         }
 
         PlatformBindingsProvider bindingManager = new PlatformBindingsProvider();
-        PlatformBindings currentServices = bindingManager.LoadPlatformBindings(_options.PlatformType);
+        PlatformBindings currentServices = bindingManager.GetCurrentBindings(_options.PlatformType);
         // This is the product key from the options, not the session key; it opens the local key
         // file and encrypts the saved activation.
         SymmetricKey publicAesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
-        RsaKeyFile fileService = new RsaKeyFile(_options.PlatformType, _options.Version, FileNames.GetRsaKeyFile());
-        if (!fileService.Exists())
+        RsaKeyFile fileService = new RsaKeyFile(_options.PlatformType, _options.Version, FileNames.GetRsaKeyFileName());
+        if (!fileService.StoredFileExists())
         {
             return null;
         }
@@ -245,7 +245,7 @@ internal sealed class ActivationService
 
         // The request file is deleted only after a successful save, so a failed attempt can be
         // retried with the same response.
-        fileService.DeleteActivationRequestFile();
+        fileService.DeleteStoredFile();
 
         return content;
     }
@@ -294,7 +294,7 @@ internal sealed class ActivationService
             Launches = 0,
             LaunchesMax = _options.TrialPeriod.LaunchesQuantity,
             CurrentBindings = currentServices,
-            PlatformBindingKeys = PlatformKeyProvider.GetBindingsKeys(currentServices.PlatformType)
+            PlatformBindingKeys = PlatformKeyProvider.GetPlatformBindingKeys(currentServices.PlatformType)
         };
         return content;
     }

@@ -1,8 +1,8 @@
 using System;
 using System.Collections.Generic;
-using ItpLibraryNet.Bo;
-using ItpLibraryNet.Bo.Core;
-using ItpLibraryNet.Bo.Core.Local;
+using WeldaLio.Bo;
+using WeldaLio.Bo.Core;
+using WeldaLio.Bo.Core.Local;
 
 internal sealed class LicenseConnectionStore : EncryptedFileStore
 {
@@ -12,21 +12,21 @@ internal sealed class LicenseConnectionStore : EncryptedFileStore
     public LicenseConnectionStore(PlatformType platformType, Guid appId)
     {
         var folderPath = AppPaths.GetStoragePath(platformType, appId);
-        SetConnectionFilePath(System.IO.Path.Combine(folderPath, FileNames.RemoteConnectionsFile()));
+        SetStoredPathTrimmed(System.IO.Path.Combine(folderPath, FileNames.RemoteConnectionsFile()));
     }
 
     public bool SaveConnections(SymmetricKey symmetricKey, RemoteServices remoteServices)
     {
         var localRemoteConnections = BuildConnections(remoteServices);
         localRemoteConnections = Arrange(localRemoteConnections);
-        return TryEncryptAndSaveSerializedObject(XmlSerializer, symmetricKey, localRemoteConnections);
+        return SaveEncrypted(XmlSerializer, symmetricKey, localRemoteConnections);
     }
 
     public bool TryLoadConnections(SymmetricKey symmetricKey, out LocalRemoteConnections connections)
     {
         connections = null;
         // On a failed read or decrypt, connections stays null and false is returned.
-        if (!TryReadAndDecryptSerializedObject(XmlSerializer, symmetricKey, out object readObject))
+        if (!LoadEncrypted(XmlSerializer, symmetricKey, out object readObject))
         {
             return false;
         }

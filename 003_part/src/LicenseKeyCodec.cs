@@ -69,12 +69,12 @@ internal sealed class LicenseKeyCodec : OfflineCodeGeneratorBase
 	{
 		licenseData = null;
 		// The format check runs first, so malformed input is rejected before any decoding work.
-		if(! CodeVerifier.VerifyCode(code))
+		if(! CodeVerifier.Verify(code))
 		{
 			return false;
 		}
 		// Matching runs on the code with all CrRegex matches removed.
-		Match match = LicenseRegexPatterns.DataCrCrcRegex.Match(LicenseRegexPatterns.CrRegex.Replace(code, string.Empty));
+		Match match = LicenseRegexPatterns.OfflineCodeRegex.Match(LicenseRegexPatterns.CleanupRegex.Replace(code, string.Empty));
 		if (! match.Success)
 		{
 			return false;
@@ -95,7 +95,7 @@ internal sealed class LicenseKeyCodec : OfflineCodeGeneratorBase
 			byte[] decompressed;
 			// The steps run as Base64, then decrypt, then decompress, then decode with the system
 			// default code page. The text must use the same code page on both ends.
-			DataDecompressor.DecompressBytes(cipher.Decrypt(encrypted), out decompressed);
+			DataDecompressor.Decompress(cipher.Decrypt(encrypted), out decompressed);
 			string text = Encoding.Default.GetString(decompressed);
 			if(prefix == "RC-")
 			{

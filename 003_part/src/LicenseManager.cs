@@ -90,14 +90,14 @@ internal sealed class LicenseManager
 
     private void StartLicenseCheckWorker()
     {
-        if (licenseCheckWorker.aam())
+        if (licenseCheckWorker.IsRunning())
         {
             return;
         }
-        licenseCheckWorker.aar(
+        licenseCheckWorker.Start(
             delegate
             {
-                if (!LicenseChecker.mk(KeyMaterial.akl()))
+                if (!LicenseChecker.VerifyCallingAssembly(KeyMaterial.akl()))
                 {
                     Environment.Exit(0);
                     return;
@@ -126,20 +126,20 @@ internal sealed class LicenseManager
         }
         LicenseConnectionStore localServicePersistence =
             new LicenseConnectionStore(options.PlatformType, options.Version);
-        SymmetricKey symmetricKey = AesKeys.aic(options.AesEncryptionKey);
-        if (!localServicePersistence.md())
+        SymmetricKey symmetricKey = AesKeys.ToSymmetricKey(options.AesEncryptionKey);
+        if (!localServicePersistence.StoredFileExists())
         {
             localServicePersistence.SaveConnections(symmetricKey, AesKeys.ahz(options.RemoteServices));
         }
 
         var bindingsProvider = new PlatformBindingsProvider();
-        PlatformBindings platformBindings = bindingsProvider.akh(options.PlatformType);
+        PlatformBindings platformBindings = bindingsProvider.GetCurrentBindings(options.PlatformType);
 
         if (options.TrialPeriod.Enabled)
         {
             LocalActivationStore activationPersistence =
                 new LocalActivationStore(options.PlatformType, options.Version);
-            if (activationPersistence.md() &&
+            if (activationPersistence.StoredFileExists() &&
                 activationPersistence.TryLoad(symmetricKey, platformBindings, out activation) &&
                 activation.UseLaunchesLimit)
             {
@@ -151,7 +151,7 @@ internal sealed class LicenseManager
 
         LicenseStore registrationPersistence =
             new LicenseStore(options.PlatformType, options.Version);
-        if (registrationPersistence.md())
+        if (registrationPersistence.StoredFileExists())
         {
             registrationPersistence.uq(symmetricKey, platformBindings, out registration);
         }
@@ -159,7 +159,7 @@ internal sealed class LicenseManager
 
     public void StartVerificationWorker()
     {
-        if (verificationWorker.aam())
+        if (verificationWorker.IsRunning())
         {
             return;
         }
@@ -167,7 +167,7 @@ internal sealed class LicenseManager
         {
             return;
         }
-        verificationWorker.aar(
+        verificationWorker.Start(
             delegate
             {
                 WaitForInitialization();
@@ -553,12 +553,12 @@ internal sealed class LicenseManager
         activation = localLicenseActivationService.GetActivation();
         if (activation == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477825));
+            popupManager.Write(StringResolver.GetString(-962477825));
             return ClientActivationResponseCode.CannotActivate;
         }
         if (activation.ClientResponseCode != ClientActivationResponseCode.Ok)
         {
-            popupManager.uk(activation.Message);
+            popupManager.Write(activation.Message);
             return activation.ClientResponseCode;
         }
         return ClientActivationResponseCode.Ok;
@@ -570,7 +570,7 @@ internal sealed class LicenseManager
         {
             return OrderCodeValidation.VerifyCode(code);
         }
-        return CodeVerifier.ake(code);
+        return CodeVerifier.ValidateLicenseCode(code);
     }
 
     private bool IsRenewalCodeValid(ProtectionScheme scheme, string code)
@@ -579,7 +579,7 @@ internal sealed class LicenseManager
         {
             return OrderCodeValidation.VerifyCode(code);
         }
-        return CodeVerifier.akf(code);
+        return CodeVerifier.ValidateRenewalCode(code);
     }
 
     public ClientRegistrationResponseCode RegisterWithCode(string licenseCode)
@@ -587,7 +587,7 @@ internal sealed class LicenseManager
         WaitForInitialization();
         ClientRegistrationResponseCode clientRegistrationResponseCode;
         RegistrationCodeSubmitter localLicenseRegistrationService = new RegistrationCodeSubmitter(popupManager);
-        clientRegistrationResponseCode = localLicenseRegistrationService.zo(options, GetProxySettings(), licenseCode, out registration);
+        clientRegistrationResponseCode = localLicenseRegistrationService.RegisterLicense(options, GetProxySettings(), licenseCode, out registration);
         if (clientRegistrationResponseCode == ClientRegistrationResponseCode.ComputersLimitUnbindAllowed)
         {
             PlatformBindings[] platformsToUnbind;
@@ -603,7 +603,7 @@ internal sealed class LicenseManager
             LocalUnbindManyHardware localUnbindHardware = localComputerUnbindingService.UnbindMany(licenseCode, platformsToUnbind);
             if (localUnbindHardware == null)
             {
-                popupManager.uk(StringResolver.GetString(-962477888));
+                popupManager.Write(StringResolver.GetString(-962477888));
                 return clientRegistrationResponseCode;
             }
             LocalUnbindHardwareResult localUnbindHardwareResult;
@@ -611,14 +611,14 @@ internal sealed class LicenseManager
             if (TryFindUnbindResult(localUnbindHardware.UnbindResults, ClientDeregisterSoftwareResponseCode.CannotDeregister, out localUnbindHardwareResult) ||
                 TryFindUnbindResult(localUnbindHardware.UnbindResults, ClientDeregisterSoftwareResponseCode.WrongRequest, out localUnbindHardwareResult))
             {
-                popupManager.uk(localUnbindHardwareResult.Message);
+                popupManager.Write(localUnbindHardwareResult.Message);
                 return clientRegistrationResponseCode;
             }
-            clientRegistrationResponseCode = localLicenseRegistrationService.zo(options, GetProxySettings(), licenseCode, out registration);
+            clientRegistrationResponseCode = localLicenseRegistrationService.RegisterLicense(options, GetProxySettings(), licenseCode, out registration);
         }
         if (clientRegistrationResponseCode == ClientRegistrationResponseCode.Ok)
         {
-            ProjectCodeStore.zw(options.ProjectId, licenseCode);
+            ProjectCodeStore.SaveLicenseToRegistry(options.ProjectId, licenseCode);
         }
         return clientRegistrationResponseCode;
     }
@@ -628,11 +628,11 @@ internal sealed class LicenseManager
         WaitForInitialization();
         LocalActivationStore activationPersistence = new LocalActivationStore(options.PlatformType,
                                                                               options.Version);
-        if (!activationPersistence.md())
+        if (!activationPersistence.StoredFileExists())
         {
             return ClientDeactivateSoftwareResponseCode.NotActivated;
         }
-        if (!activationPersistence.mc())
+        if (!activationPersistence.DeleteStoredFile())
         {
             return ClientDeactivateSoftwareResponseCode.CannotDeactivate;
         }
@@ -644,10 +644,10 @@ internal sealed class LicenseManager
     {
         WaitForInitialization();
         LocalRegistration localRegistration;
-        SymmetricKey symmetricKey = AesKeys.aic(options.AesEncryptionKey);
+        SymmetricKey symmetricKey = AesKeys.ToSymmetricKey(options.AesEncryptionKey);
         LicenseStore registrationPersistence = new LicenseStore(options.PlatformType,
                                                                 options.Version);
-        if (!registrationPersistence.md())
+        if (!registrationPersistence.StoredFileExists())
         {
             return ClientDeregisterSoftwareResponseCode.LicenseNotFound;
         }
@@ -665,19 +665,19 @@ internal sealed class LicenseManager
             localRegistration.LicenseInfo.LicenseCode, new[] {localRegistration.CurrentBindings});
         if (localUnbindHardware == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477888));
+            popupManager.Write(StringResolver.GetString(-962477888));
             return ClientDeregisterSoftwareResponseCode.CannotDeregister;
         }
         LocalUnbindHardwareResult localUnbindHardwareResult;
         if (TryFindUnbindResult(localUnbindHardware.UnbindResults, ClientDeregisterSoftwareResponseCode.CannotDeregister, out localUnbindHardwareResult) ||
             TryFindUnbindResult(localUnbindHardware.UnbindResults, ClientDeregisterSoftwareResponseCode.WrongRequest, out localUnbindHardwareResult))
         {
-            popupManager.uk(localUnbindHardwareResult.Message);
+            popupManager.Write(localUnbindHardwareResult.Message);
             return localUnbindHardwareResult.ResponseCode;
         }
-        registrationPersistence.mc();
+        registrationPersistence.DeleteStoredFile();
         SoftwareDeregistrar renewalPersistence = new SoftwareDeregistrar(options.PlatformType, options.Version);
-        renewalPersistence.mc();
+        renewalPersistence.DeleteStoredFile();
         registration = null;
         return ClientDeregisterSoftwareResponseCode.Ok;
     }
@@ -703,32 +703,32 @@ internal sealed class LicenseManager
         WaitForInitialization();
         if (!IsRenewalCodeValid(options.ProtectionScheme, renewalCode))
         {
-            popupManager.uk(StringResolver.GetString(-962477913));
+            popupManager.Write(StringResolver.GetString(-962477913));
             return ClientRenewalResponseCode.WrongRenewalCode;
         }
         if (!IsLicenseCodeValid(options.ProtectionScheme, licenseCode))
         {
-            popupManager.uk(StringResolver.GetString(-962477922));
+            popupManager.Write(StringResolver.GetString(-962477922));
             return ClientRenewalResponseCode.WrongLicenseCode;
         }
         ProxySettings proxySettings = GetProxySettings();
         RenewalClient renewalService = new RenewalClient(options, proxySettings);
-        LocalRenewal localRenewal = renewalService.aiy(renewalCode, licenseCode);
+        LocalRenewal localRenewal = renewalService.GetLocalRenewal(renewalCode, licenseCode);
         if (localRenewal == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477703));
+            popupManager.Write(StringResolver.GetString(-962477703));
             return ClientRenewalResponseCode.CannotRenew;
         }
         if (localRenewal.ClientResponseCode != ClientRenewalResponseCode.Ok)
         {
-            popupManager.uk(string.IsNullOrEmpty(localRenewal.Message) ? localRenewal.ClientResponseCode.ToString() : localRenewal.Message);
+            popupManager.Write(string.IsNullOrEmpty(localRenewal.Message) ? localRenewal.ClientResponseCode.ToString() : localRenewal.Message);
             return localRenewal.ClientResponseCode;
         }
         registration.LicenseInfo = localRenewal.LicenseInfo;
         LicenseStore registrationPersistence = new LicenseStore(options.PlatformType,
                                                                 options.Version);
-        SymmetricKey symmetricKey = AesKeys.aic(options.AesEncryptionKey);
-        registrationPersistence.up(symmetricKey, registration);
+        SymmetricKey symmetricKey = AesKeys.ToSymmetricKey(options.AesEncryptionKey);
+        registrationPersistence.TrySave(symmetricKey, registration);
         return ClientRenewalResponseCode.Ok;
     }
 
@@ -737,7 +737,7 @@ internal sealed class LicenseManager
         WaitForInitialization();
         if (!TextValidation.IsEmailValid(email))
         {
-            popupManager.uk(StringResolver.GetString(-962477752));
+            popupManager.Write(StringResolver.GetString(-962477752));
             return ClientSubscribeForNewsResponseCode.WrongEmail;
         }
         ProxySettings proxySettings = GetProxySettings();
@@ -745,12 +745,12 @@ internal sealed class LicenseManager
         LocalSubscribeForNews localSubscribeForNews = localSubscribeService.apa(email);
         if (localSubscribeForNews == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477787));
+            popupManager.Write(StringResolver.GetString(-962477787));
             return ClientSubscribeForNewsResponseCode.CannotSubscribe;
         }
         if (localSubscribeForNews.ClientResponseCode != ClientSubscribeForNewsResponseCode.Ok)
         {
-            popupManager.uk(localSubscribeForNews.Message);
+            popupManager.Write(localSubscribeForNews.Message);
             return localSubscribeForNews.ClientResponseCode;
         }
         return ClientSubscribeForNewsResponseCode.Ok;
@@ -770,11 +770,11 @@ internal sealed class LicenseManager
         {
             return ClientLicenseValidationResponseCode.FeatureIsDisabled;
         }
-        SymmetricKey symmetricKey = AesKeys.aic(options.AesEncryptionKey);
+        SymmetricKey symmetricKey = AesKeys.ToSymmetricKey(options.AesEncryptionKey);
         LicenseValidationFile licenseValidationPersistence = new LicenseValidationFile(
             options.PlatformType, options.Version);
         LocalLicenseValidation localLicenseValidation;
-        if (licenseValidationPersistence.md())
+        if (licenseValidationPersistence.StoredFileExists())
         {
             licenseValidationPersistence.LoadValidation(symmetricKey, out localLicenseValidation);
             if (localLicenseValidation != null && registration.LicenseInfo.LicenseValidationDays > 0)
@@ -820,7 +820,7 @@ internal sealed class LicenseManager
     {
         WaitForInitialization();
         string usedLicense;
-        if (ProjectCodeStore.zx(options.ProjectId, out usedLicense))
+        if (ProjectCodeStore.LoadLicenseFromRegistry(options.ProjectId, out usedLicense))
         {
             return usedLicense;
         }
@@ -1119,7 +1119,7 @@ internal sealed class LicenseManager
         ProxySettings proxySettings = GetProxySettings();
         ActivationService localLicenseActivationService = new ActivationService(options, proxySettings);
         var request = localLicenseActivationService.BuildActivationRequest();
-        if (!CertificateFile.ajh(filePath, request))
+        if (!CertificateFile.TryWriteBytes(filePath, request))
         {
             return ClientActivationRequestResponseCode.CannotCreateCertificate;
         }
@@ -1142,7 +1142,7 @@ internal sealed class LicenseManager
             return ClientActivationResponseCode.WrongRequest;
         }
         byte[] response;
-        if (!CertificateFile.aji(filePath, out response))
+        if (!CertificateFile.TryReadBytes(filePath, out response))
         {
             return ClientActivationResponseCode.WrongRequest;
         }
@@ -1151,12 +1151,12 @@ internal sealed class LicenseManager
         activation = localLicenseActivationService.ProcessActivationResponse(response);
         if (activation == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477825));
+            popupManager.Write(StringResolver.GetString(-962477825));
             return ClientActivationResponseCode.CannotActivate;
         }
         if (activation.ClientResponseCode != ClientActivationResponseCode.Ok)
         {
-            popupManager.uk(activation.Message);
+            popupManager.Write(activation.Message);
             return activation.ClientResponseCode;
         }
         return ClientActivationResponseCode.Ok;
@@ -1171,12 +1171,12 @@ internal sealed class LicenseManager
         }
         ProxySettings proxySettings = GetProxySettings();
         RegistrationClient localLicenseRegistrationService = new RegistrationClient(options, proxySettings);
-        var request = localLicenseRegistrationService.zk(licenseCode);
-        if (!CertificateFile.ajh(filePath, request))
+        var request = localLicenseRegistrationService.RequestRegistrationBlob(licenseCode);
+        if (!CertificateFile.TryWriteBytes(filePath, request))
         {
             return ClientRegistrationRequestResponseCode.CannotCreateCertificate;
         }
-        ProjectCodeStore.zw(options.ProjectId, licenseCode);
+        ProjectCodeStore.SaveLicenseToRegistry(options.ProjectId, licenseCode);
         return ClientRegistrationRequestResponseCode.Ok;
     }
 
@@ -1188,21 +1188,21 @@ internal sealed class LicenseManager
             return ClientRegistrationResponseCode.WrongRequest;
         }
         byte[] response;
-        if (!CertificateFile.aji(filePath, out response))
+        if (!CertificateFile.TryReadBytes(filePath, out response))
         {
             return ClientRegistrationResponseCode.WrongRequest;
         }
         ProxySettings proxySettings = GetProxySettings();
         RegistrationClient localLicenseRegistrationService = new RegistrationClient(options, proxySettings);
-        registration = localLicenseRegistrationService.zl(response);
+        registration = localLicenseRegistrationService.CompleteRegistration(response);
         if (registration == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477813));
+            popupManager.Write(StringResolver.GetString(-962477813));
             return ClientRegistrationResponseCode.CannotRegister;
         }
         if (registration.ClientResponseCode != ClientRegistrationResponseCode.Ok)
         {
-            popupManager.uk(registration.Message);
+            popupManager.Write(registration.Message);
             return registration.ClientResponseCode;
         }
         return ClientRegistrationResponseCode.Ok;
@@ -1222,7 +1222,7 @@ internal sealed class LicenseManager
         ProxySettings proxySettings = GetProxySettings();
         RenewalClient renewalService = new RenewalClient(options, proxySettings);
         var request = renewalService.aje(licenseCode, renewalCode);
-        if (!CertificateFile.ajh(filePath, request))
+        if (!CertificateFile.TryWriteBytes(filePath, request))
         {
             return ClientRenewalRequestResponseCode.CannotCreateCertificate;
         }
@@ -1237,7 +1237,7 @@ internal sealed class LicenseManager
             return ClientRenewalResponseCode.WrongRequest;
         }
         byte[] response;
-        if (!CertificateFile.aji(filePath, out response))
+        if (!CertificateFile.TryReadBytes(filePath, out response))
         {
             return ClientRenewalResponseCode.WrongRequest;
         }
@@ -1246,12 +1246,12 @@ internal sealed class LicenseManager
         LocalRenewal localRenewal = renewalService.ajf(response);
         if (localRenewal == null)
         {
-            popupManager.uk(StringResolver.GetString(-962477703));
+            popupManager.Write(StringResolver.GetString(-962477703));
             return ClientRenewalResponseCode.CannotRenew;
         }
         if (localRenewal.ClientResponseCode != ClientRenewalResponseCode.Ok)
         {
-            popupManager.uk(localRenewal.Message);
+            popupManager.Write(localRenewal.Message);
             return localRenewal.ClientResponseCode;
         }
         registration.LicenseInfo = localRenewal.LicenseInfo;
@@ -1263,12 +1263,12 @@ internal sealed class LicenseManager
         WaitForInitialization();
         if (IsLicensed())
         {
-            popupManager.uk(StringResolver.GetString(-962477588));
+            popupManager.Write(StringResolver.GetString(-962477588));
             return;
         }
         if (IsTrialActivated())
         {
-            popupManager.uk(StringResolver.GetString(-962477657));
+            popupManager.Write(StringResolver.GetString(-962477657));
             return;
         }
         ShowPopup(PopupType.TrialActivationDirectly);
@@ -1336,11 +1336,11 @@ internal sealed class LicenseManager
                 default:
                     return;
                 case ShowRegistrationPopupType.ShowOnEachLaunchX:
-                    if (RegistrationPopupCounter.mh(options.Version, options.PopupsSettingsV2.ShowRegistrationTypeValue.Value))
+                    if (RegistrationPopupCounter.IsWithinUsageLimit(options.Version, options.PopupsSettingsV2.ShowRegistrationTypeValue.Value))
                     {
                         ShowRegistrationPopup();
                     }
-                    RegistrationPopupCounter.mg(options.Version);
+                    RegistrationPopupCounter.IncrementUsageCount(options.Version);
                     return;
                 case ShowRegistrationPopupType.ShowOnEachDayX:
                     if (TrialRegistry.IsExpired(options.Version, options.PopupsSettingsV2.ShowRegistrationTypeValue.Value))
@@ -1394,7 +1394,7 @@ internal sealed class LicenseManager
         {
             productUpdateInfo.Changes = HttpUtility.HtmlDecode(productUpdateInfo.Changes);
         }
-        byte[] serializedUpdates = XmlFileLoader.ahy(XmlSerializers.LocalProductUpdateInfos, localProductUpdateInfo);
+        byte[] serializedUpdates = XmlFileLoader.Serialize(XmlSerializers.LocalProductUpdateInfos, localProductUpdateInfo);
         updatesXml = Encoding.Default.GetString(serializedUpdates);
         message = localProductUpdates.Message;
         return localProductUpdates.ClientResponseCode;

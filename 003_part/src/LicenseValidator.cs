@@ -32,7 +32,7 @@ internal sealed class LicenseValidator
             return null;
 
         var _helper = new PlatformBindingsProvider();
-        var _platformBindings = _helper.akh(_project.PlatformType);
+        var _platformBindings = _helper.GetCurrentBindings(_project.PlatformType);
 
         var _request = new LicenseValidationRequest
         {
@@ -41,9 +41,9 @@ internal sealed class LicenseValidator
             LicenseCode = licenseCode
         };
         RsaService.ImportKey(_project.RsaPublicKeyBlob, out RsaPublicKey serverPublicKey);
-        var aesKey = AesKeys.aic(_project.AesEncryptionKey);
+        var aesKey = AesKeys.ToSymmetricKey(_project.AesEncryptionKey);
         var _requester = new RequestSender(_project.PlatformType, _proxySettings);
-        if (!_requester.aaa(RequestType.LicenseValidation, _request, aesKey, serverPublicKey, _project.Version,
+        if (!_requester.SendRequest(RequestType.LicenseValidation, _request, aesKey, serverPublicKey, _project.Version,
             out Object response))
             return null;
 
@@ -58,7 +58,7 @@ internal sealed class LicenseValidator
             {
                 _regFile.LicenseInfo = _response.LicenseInfo;
                 _regFile.ClientResponseCode = ResponseCodeConverter.ConvertLicenseValidationToRegistrationResponse(_response.ResponseCode);
-                _caching.up(aesKey, _regFile);
+                _caching.TrySave(aesKey, _regFile);
             }
         }
 

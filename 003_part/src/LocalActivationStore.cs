@@ -11,20 +11,20 @@ internal sealed class LocalActivationStore : EncryptedFileStore
 
 	public LocalActivationStore(PlatformType platform, Guid productId)
 	{
-		string folder = AppPaths.lf(platform, productId);
-		this.lz(Path.Combine(folder, FileNames.jt()));
+		string folder = AppPaths.GetStoragePath(platform, productId);
+		this.SetStoredPathTrimmed(Path.Combine(folder, FileNames.jt()));
 	}
 
 	public bool Save(SymmetricKey key, LocalActivation activation)
 	{
-		return this.ma(LocalActivationStore.Serializer, key, activation);
+		return this.SaveEncrypted(LocalActivationStore.Serializer, key, activation);
 	}
 
 	public bool TryLoad(SymmetricKey key, PlatformBindings bindings, out LocalActivation activation)
 	{
 		activation = null;
 		object loaded;
-		if (!this.mb(LocalActivationStore.Serializer, key, out loaded))
+		if (!this.LoadEncrypted(LocalActivationStore.Serializer, key, out loaded))
 		{
 			return false;
 		}

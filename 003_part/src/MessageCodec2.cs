@@ -42,8 +42,8 @@ internal sealed class MessageCodec2
         try
         {
             SymmetricCipher saver1 = new SymmetricCipher(publicAesKey);
-            byte[] decryptedSerializedData = saver1.DecryptSymmetricKey(serializedObj);
-            obj = XmlFileLoader.DeserializeObjectFromBytes(decryptedSerializedData, serializer);
+            byte[] decryptedSerializedData = saver1.Decrypt(serializedObj);
+            obj = XmlFileLoader.Deserialize(decryptedSerializedData, serializer);
         }
         catch
         {
@@ -78,9 +78,9 @@ internal sealed class MessageCodec2
             return null;
         }
 
-        byte[] serializedObj = XmlFileLoader.SerializeObjectToBytes(serializer, obj);
+        byte[] serializedObj = XmlFileLoader.Serialize(serializer, obj);
         SymmetricCipher saver1 = new SymmetricCipher(publicAesKey);
-        return saver1.EncryptSymmetricKey(serializedObj);
+        return saver1.Encrypt(serializedObj);
     }
 
     private static XmlSerializer FindXmlSerializerRequest(RequestType type)

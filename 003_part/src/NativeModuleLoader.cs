@@ -99,7 +99,7 @@ internal sealed class NativeModuleLoader : IDisposable
         if (!File.Exists(location))
             return false;
         var _checksum = Convert.FromBase64String((Is64BitProcess() ? ModuleSettings.Win64Values.ModuleKey64 : ModuleSettings.Win32Values.ModuleKey).TrimEnd(new char[0]));
-        var _response = FileReader.rx(location);
+        var _response = FileReader.ComputeFileSha256(location);
         return ArrayEqualityHelper.ArraysEqual(_checksum, _response);
     }
 

@@ -107,7 +107,7 @@ internal sealed class OfflineLicenseCodec : OfflineCodeGeneratorBase
             var secureDataProvider = new SymmetricCipher(aesKey);
             string decryptedBody;
             byte[] decryptBodyBytes;
-            DataDecompressor.Decompress(secureDataProvider.DecryptSymmetricKey(encryptedBody), out decryptBodyBytes);
+            DataDecompressor.Decompress(secureDataProvider.Decrypt(encryptedBody), out decryptBodyBytes);
             // Encoding.Default depends on the system code page, so names outside ASCII can read
             // differently on other machines.
             decryptedBody = System.Text.Encoding.Default.GetString(decryptBodyBytes);

@@ -32,7 +32,7 @@ internal static class ProjectCodeStore
 
     public static bool SaveLicenseToRegistry(Guid projectId, string serialized)
     {
-        return RegistryStore.WriteKeyValueSafe(Registry.CurrentUser, StringResolver.GetString(-962475871), FullKeyName(projectId), GetString(serialized));
+        return RegistryStore.WriteValue(Registry.CurrentUser, StringResolver.GetString(-962475871), FullKeyName(projectId), GetString(serialized));
     }
 
     /// <summary>
@@ -43,7 +43,7 @@ internal static class ProjectCodeStore
     {
         serialized = string.Empty;
         string text;
-        if (!RegistryStore.ReadKeyValueSafe(Registry.CurrentUser, StringResolver.GetString(-962475871), FullKeyName(projectId), out text))
+        if (!RegistryStore.TryReadValue(Registry.CurrentUser, StringResolver.GetString(-962475871), FullKeyName(projectId), out text))
         {
             return false;
         }

@@ -46,7 +46,7 @@ internal sealed class RegistrationClient
         PlatformBindings currentBindings = currentProvider.GetCurrentBindings(_options.PlatformType);
         LocalRegistration localRegistration = CreateLocalRegistrationOffline(currentBindings, orderCode);
         LicenseStore serializationUseCase = new LicenseStore(_options.PlatformType, _options.Version);
-        SymmetricKey aesKey = AesKeys.Create(_options.AesEncryptionKey);
+        SymmetricKey aesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
         // The registration is returned only after it has been persisted, so callers never get a
         // result that is absent from local storage.
         if (!serializationUseCase.TrySave(aesKey, localRegistration))
@@ -70,7 +70,7 @@ internal sealed class RegistrationClient
         LicenseData2 orderInfo;
         // Decoding with the offline key also validates the code. A code that fails to decode, or
         // that belongs to another project, yields WrongLicenseCode with no other fields set.
-        if (!LicenseKeyCodec.TryReadLicense(orderCode, AesKeys.Create(_options.OfflineEncryptionKey), out orderInfo))
+        if (!LicenseKeyCodec.TryReadLicense(orderCode, AesKeys.ToSymmetricKey(_options.OfflineEncryptionKey), out orderInfo))
         {
             localRegistration.ClientResponseCode = ClientRegistrationResponseCode.WrongLicenseCode;
             return localRegistration;
@@ -243,7 +243,7 @@ internal sealed class RegistrationClient
         // The server's public key encrypts the per-request key. The client's own key is filled in
         // by RequestSender, not here.
         RsaService.ImportKey(_options.RsaPublicKeyBlob, out serverRsaPublicKey);
-        SymmetricKey aesKey = AesKeys.Create(_options.AesEncryptionKey);
+        SymmetricKey aesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
         RequestSender useCase = new RequestSender(_options.PlatformType, _proxySettings);
         object objResponse;
         if (!useCase.SendRequest(RequestType.Registration, request, aesKey, serverRsaPublicKey, _options.Version, out objResponse))
@@ -298,7 +298,7 @@ internal sealed class RegistrationClient
 
         RsaPublicKey serverRsaPublicKey;
         RsaService.ImportKey(_options.RsaPublicKeyBlob, out serverRsaPublicKey);
-        SymmetricKey aesKey = AesKeys.Create(_options.AesEncryptionKey);
+        SymmetricKey aesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
 
         // The new RSA pair is stored, encrypted and paired with the current bindings, because
         // CompleteRegistration needs the private half to read the server's answer.
@@ -331,10 +331,10 @@ internal sealed class RegistrationClient
         }
         PlatformBindingsProvider provider = new PlatformBindingsProvider();
         PlatformBindings platformBindings = provider.GetCurrentBindings(_options.PlatformType);
-        SymmetricKey aesKey = AesKeys.Create(_options.AesEncryptionKey);
+        SymmetricKey aesKey = AesKeys.ToSymmetricKey(_options.AesEncryptionKey);
 
         RsaKeyFile rsaKeyFile = new RsaKeyFile(_options.PlatformType, _options.Version, FileNames.GetRsaKeyFileName());
-        if (!rsaKeyFile.InformationRead())
+        if (!rsaKeyFile.StoredFileExists())
         {
             return null;
         }
@@ -369,7 +369,7 @@ internal sealed class RegistrationClient
 
         // The key file is cleared only after the registration is saved. Every earlier failure
         // returns before this point.
-        rsaKeyFile.InformationClear();
+        rsaKeyFile.DeleteStoredFile();
         return localRegistration;
     }
 

@@ -96,7 +96,7 @@ internal sealed class RegistrationCodeSubmitter
         localRegistration.RenewalPublicIds = CalculateRenewalPublicIds(localRegistration.RenewalPublicIds, localRenewal.PublicId);
 
         LicenseStore localUseCase = new LicenseStore(options.PlatformType, options.Version);
-        SymmetricKey aesKey = AesKeys.Create(options.AesEncryptionKey);
+        SymmetricKey aesKey = AesKeys.ToSymmetricKey(options.AesEncryptionKey);
         // Ok is returned whether or not this save succeeds. The in-memory registration is already
         // updated at this point.
         localUseCase.TrySave(aesKey, localRegistration);

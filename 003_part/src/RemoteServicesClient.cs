@@ -27,7 +27,7 @@ internal sealed class RemoteServicesClient
 			ClientRsaPublicKey = clientRsaPublicKey
 		};
 		SymmetricCipher symmetricCipher = new SymmetricCipher();
-		SymmetricKey symmetricKey = symmetricCipher.aed();
+		SymmetricKey symmetricKey = symmetricCipher.GetRandomKey();
 		byte[] array = MessageCodec2.SerializeRequest(RequestType.GetRemoteServices, requestBase, symmetricKey);
 		byte[] array2 = SymmetricKeyCodec.EncryptKeyWithRsa(symmetricKey, serverPublicKey);
 		byte[] array3 = MessageCodec.EncodeWithGuid(RequestType.GetRemoteServices, array2, array, productId);
@@ -69,15 +69,15 @@ internal sealed class RemoteServicesClient
 	{
 		response = null;
 		HttpTransport transport = new HttpTransport(this.proxySettings);
-		transport.kd(url);
+		transport.CreateRequest(url);
 		List<KeyValuePair<string, string>> list = new List<KeyValuePair<string, string>>();
 		list.Add(new KeyValuePair<string, string>(RequestType.GetRemoteServices.ToString(), Convert.ToBase64String(message)));
-		if (!transport.kf(list, StringResolver.GetString(-962476412)))
+		if (!transport.SendRequest(list, StringResolver.GetString(-962476412)))
 		{
 			return false;
 		}
 		Encoding encoding;
-		if (!transport.kg(65536, out response, out encoding))
+		if (!transport.GetResponse(65536, out response, out encoding))
 		{
 			return false;
 		}

@@ -7,13 +7,13 @@ internal static class TrialRegistry
 {
 	public static bool WriteTimestamp(Guid productId)
 	{
-		return RegistryStore.kv(Registry.CurrentUser, StringResolver.GetString(-962475963), TrialRegistry.GetValueName(productId), TrialRegistry.GetTimestamp());
+		return RegistryStore.WriteValue(Registry.CurrentUser, StringResolver.GetString(-962475963), TrialRegistry.GetValueName(productId), TrialRegistry.GetTimestamp());
 	}
 
 	public static bool IsExpired(Guid productId, int trialDays)
 	{
 		string text;
-		if (!RegistryStore.kw(Registry.CurrentUser, StringResolver.GetString(-962475963), TrialRegistry.GetValueName(productId), out text))
+		if (!RegistryStore.TryReadValue(Registry.CurrentUser, StringResolver.GetString(-962475963), TrialRegistry.GetValueName(productId), out text))
 		{
 			return true;
 		}
@@ -39,7 +39,7 @@ internal static class TrialRegistry
 
 	private static string GetValueName(Guid productId)
 	{
-		return string.Format(StringResolver.GetString(-962475921), productId.ToString(StringResolver.GetString(-962475908)), AppPaths.lk());
+		return string.Format(StringResolver.GetString(-962475921), productId.ToString(StringResolver.GetString(-962475908)), AppPaths.GetDataFolderName());
 	}
 
 	private static string GetTimestamp()

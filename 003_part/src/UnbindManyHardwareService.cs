@@ -51,7 +51,7 @@ internal sealed class UnbindManyHardwareService
         // Запрос на сервер
         RequestSender box = new RequestSender(_options.PlatformType, _proxySettings);
         object respObj;
-        if (!box.ExecuteApiMethod(RequestType.UnbindManyHardware, request, aesKey, serverPublicKey, _options.Version, out respObj))
+        if (!box.SendRequest(RequestType.UnbindManyHardware, request, aesKey, serverPublicKey, _options.Version, out respObj))
         {
             return null;
         }

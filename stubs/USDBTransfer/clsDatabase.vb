@@ -47,7 +47,10 @@ Namespace USDBTransfer.Tables
                 If Not IO.File.Exists(sFile) Then Return False
 
                 Dim builder As New OdbcConnectionStringBuilder
+                ' Options can list no ODBC drivers off Windows and then saves a blank driver: the
+                ' stand-in's own driver takes its place.
                 builder.Driver = settings.GetReg(sPage, "MYODriver", "")
+                If builder.Driver = "" Then builder.Driver = "SQLite3"
                 builder("DATABASE") = sFile
                 builder("UID") = settings.GetReg(sPage, "MYOUsername", "")
                 builder("PWD") = crypt.decrypt_string(settings.GetReg(sPage, "MYOPassword", ""))
