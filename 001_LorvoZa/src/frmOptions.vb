@@ -94,7 +94,7 @@ IESTARTPOINT:
             AddToComboList("delimiter", "1|Tab|1,2|Comma|2")
             clCommon.FindComboItem(delimiter, clCommon.GetReg(PROFILE & "\MYOB", "delimiter", "1"), False)
             AddToComboList("firstrow", "1|Header|1,2|Data|2")
-            clCommon.FindComboItem(delimiter, clCommon.GetReg(PROFILE & "\MYOB", "firstrow", "1"), False)
+            clCommon.FindComboItem(firstrow, clCommon.GetReg(PROFILE & "\MYOB", "firstrow", "1"), False)
             Try
                 SetControlValue(current_page, strPage)
             Catch ex As Exception
