@@ -19,7 +19,9 @@ public class LicenseGuardTests
 	[Test]
 	public void GuardStopsAtFirstHiddenLookup()
 	{
-		Exception start = Assert.Throws<TypeInitializationException>(() => LicenseGuard.Initialize());
+		MethodInfo main = Type.GetType("Bootstrap, Bootstrap").GetMethod("Main", Private);
+		Exception start = Assert.Throws<TargetInvocationException>(() => main.Invoke(null, null)).InnerException;
+		Assert.That(start, Is.InstanceOf<TypeInitializationException>());
 		Assert.That(start.InnerException, Is.InstanceOf<NullReferenceException>());
 		Assert.Throws<TypeInitializationException>(() => LicenseGuard.IsActivated());
 		LocalProductUpdateInfo[] updates;
