@@ -54,7 +54,7 @@ Namespace Global.USMYOBImpFunctions
         ''' </summary>
         Public ReadOnly Property CurrentDays As Integer
             Get
-                Return LicenseGuard.GetLicenseCount() - LicenseGuard.GetUsageCount()
+                Return MaxDays - LicenseGuard.GetUsageCount()
             End Get
         End Property
 

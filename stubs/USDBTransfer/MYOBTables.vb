@@ -22,48 +22,46 @@ Namespace USDBTransfer.Tables.MYOB
         Public Property Rate As String
     End Class
 
-    Public Class CustomerCard
+    ''' <summary>
+    ''' The import fields every kind of card shares.
+    ''' </summary>
+    Public MustInherit Class Card
         Inherits MYOB_Table
-        Public Sub New(ByVal sTable As String, ByVal sKeyField As String, ByVal sImportTable As String)
+        Protected Sub New(ByVal sTable As String, ByVal sKeyField As String, ByVal sImportTable As String)
             MyBase.New(sTable, sKeyField, sImportTable)
         End Sub
         Public Property CoLastName As String
         Public Property FirstName As String
         Public Property CardID As String
         Public Property CardRecordID As String
+    End Class
+
+    Public Class CustomerCard
+        Inherits Card
+        Public Sub New(ByVal sTable As String, ByVal sKeyField As String, ByVal sImportTable As String)
+            MyBase.New(sTable, sKeyField, sImportTable)
+        End Sub
     End Class
 
     Public Class EmployeeCard
-        Inherits MYOB_Table
+        Inherits Card
         Public Sub New(ByVal sTable As String, ByVal sKeyField As String, ByVal sImportTable As String)
             MyBase.New(sTable, sKeyField, sImportTable)
         End Sub
-        Public Property CoLastName As String
-        Public Property FirstName As String
-        Public Property CardID As String
-        Public Property CardRecordID As String
     End Class
 
     Public Class PersonalCard
-        Inherits MYOB_Table
+        Inherits Card
         Public Sub New(ByVal sTable As String, ByVal sKeyField As String, ByVal sImportTable As String)
             MyBase.New(sTable, sKeyField, sImportTable)
         End Sub
-        Public Property CoLastName As String
-        Public Property FirstName As String
-        Public Property CardID As String
-        Public Property CardRecordID As String
     End Class
 
     Public Class SupplierCard
-        Inherits MYOB_Table
+        Inherits Card
         Public Sub New()
             MyBase.New("MYOB.Suppliers", "CardRecordID", "MYOB.Import_Supplier_Cards")
         End Sub
-        Public Property CoLastName As String
-        Public Property FirstName As String
-        Public Property CardID As String
-        Public Property CardRecordID As String
     End Class
 
     Public Class Item

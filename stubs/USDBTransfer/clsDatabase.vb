@@ -5,20 +5,12 @@
 Namespace USDBTransfer.Tables
 
     Public Class clsDatabase
-        Private _RegistryKey As String = "HKEY_CURRENT_USER"
         Friend Connection As OdbcConnection
 
         ''' <summary>
         ''' The registry root the connection settings are read from, as clsPrisaVel.RegistryKey.
         ''' </summary>
-        Public Property RegistryKey As String
-            Get
-                Return _RegistryKey
-            End Get
-            Set(value As String)
-                _RegistryKey = value
-            End Set
-        End Property
+        Public Property RegistryKey As String = "HKEY_CURRENT_USER"
     End Class
 
     Public Class clsMYOBDatabase
