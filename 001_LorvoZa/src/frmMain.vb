@@ -29,11 +29,13 @@ Public Class frmMain
         Dim f As New frmOptions
         f.strEnabledPages = "MYOB;LOG;"
         f.ShowDialog()
+        f.Dispose()
     End Sub
 
     Private Sub frmMain_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim f As New frmLock
         f.ShowDialog()
+        f.Dispose()
 
         btnRegister.Visible = USMYOBImportFunctions.IsTrial
         btnOK.Visible = FunctionalitiesEnabled
@@ -309,11 +311,13 @@ Public Class frmMain
     Private Sub btnRegister_Click(sender As Object, e As EventArgs) Handles btnRegister.Click
         Dim frm As New frmRegister
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 
     Private Sub btnUpdate_Click(sender As Object, e As EventArgs) Handles btnUpdate.Click
         Dim frm As New frmUpdate
         frm.AutoHide = False
         frm.ShowDialog()
+        frm.Dispose()
     End Sub
 End Class

@@ -210,6 +210,7 @@ Module modLorvoZa
                     Dim f As New frmWarnings
                     f.LogErrors = AllWarnings
                     f.ShowDialog()
+                    f.Dispose()
                 End If
 
                 Return bSaved
@@ -290,7 +291,7 @@ Module modLorvoZa
         Try
             ' A delimiter setting of 2 means comma, and any other value means tab. A first-row
             ' setting above 1 treats the file's first line as data.
-            Dim iDelimanater As Integer = clCommon.GetReg(PROFILE & "\MYOB", "delimiter", "")
+            Dim iDelimanater As Integer = clCommon.GetReg(PROFILE & "\MYOB", "delimiter", "1")
             Dim iFirstRow As Integer = clCommon.GetReg(PROFILE & "\MYOB", "firstrow", "1")
             Dim ds As DataSet = Nothing
 

@@ -66,10 +66,11 @@ Public Class FormTests
         Dim sFile As String = NewFile("saved.txt")
         clCommon.SaveReg(PROFILE & "\General", "textfile", sFile)
         Dim bLockSeen As Boolean, bRegister As Boolean, bImport As Boolean = True
-        Dim sStatus As String = "", sFileShown As String = "", sTypes As String() = Nothing
+        Dim sStatus As String = "", sFileShown As String = "", sTypes As String() = Nothing, lock As Form = Nothing
         WithDialogs(Sub() Call New frmMain().ShowDialog(), Answer(Function(d)
             If TypeOf d Is frmLock Then
                 bLockSeen = sMessages.Count = 1
+                lock = d
                 Return Press(d, "&Try")
             End If
             Dim m As frmMain = DirectCast(d, frmMain)
@@ -83,6 +84,7 @@ Public Class FormTests
 
         Assert.That(sMessages, [Is].EqualTo({"Failure: The type initializer for 'ConfigKeys' threw an exception."}))
         Assert.That(bLockSeen, [Is].True, "frmLock stays open after its failure message until Try")
+        Assert.That(lock.IsDisposed, [Is].True, "frmLock is disposed once closed, so its owned message box can't outlive its images")
         Assert.That(sTypes, [Is].EqualTo({"Accounts", "Activities", "Customer Cards", "Employee Cards", "Item Purchases", "Item Sales", "Items",
                                           "Personal Cards", "Service Purchases", "Service Sales", "Supplier Cards", "General Journals"}))
         Assert.That(sFileShown, [Is].EqualTo(sFile))

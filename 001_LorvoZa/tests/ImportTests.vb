@@ -103,6 +103,11 @@ Public Class ImportTests
 
     <Test>
     Public Sub Load_ListsFileColumnsAndTableFields()
+        ' A fresh profile, where Options was never saved, reads the file as tab-delimited.
+        clCommon.deleteRegKey(My.Computer.Registry.CurrentUser, (PROFILE & "\MYOB").TrimStart("\"c))
+        Dim sTabFile As String = IO.Path.Combine(sDir, "tab.txt")
+        IO.File.WriteAllText(sTabFile, "Number" & vbTab & "Name" & Environment.NewLine & "1-1000" & vbTab & "Cash")
+        Assert.That(Column(LoadedMain(sTabFile, "Accounts").dgvSource, 0), [Is].EqualTo({"Number", "Name"}))
         SaveOptions("2", "1")
         Dim f As frmMain = LoadedMain(WriteFile("Number,Name,Type", "1-1000,Cash,Asset"), "Accounts")
         Assert.That(Column(f.dgvSource, 0), [Is].EqualTo({"Number", "Name", "Type"}))
