@@ -228,6 +228,7 @@ Public Class frmMain
             UpdateMatched()
 
         Catch ex As Exception
+            MsgBox("Error!" & vbCrLf & ex.Message)
         End Try
     End Sub
 

@@ -30,11 +30,7 @@ Public Class frmUpdate
             System.Diagnostics.Process.Start(sBuffer.ToString())
             End
         Catch ex As Exception
-            Try
-                End
-            Catch ex2 As Exception
-                MsgBox("Unable to launch your browser.  Please manually open your browser window and go to http://www.softwarevendor.example")
-            End Try
+            MsgBox("Unable to launch your browser.  Please manually open your browser window and go to http://www.softwarevendor.example")
         End Try
 
     End Sub
@@ -115,11 +111,11 @@ Public Class frmUpdate
             currentVersion = Nothing
 
         Catch ex As Exception
-
+            labStatus.Text = "Unable to check for updates, " & ex.Message
         End Try
 
-        ' Exceptions from the check are discarded, and these steps still run so Timer1 stops and
-        ' the version label shows.
+        ' After a failed check its message stands in the status, and these steps still run so
+        ' Timer1 stops and the version label shows.
         Timer1.Enabled = False
 
         lab_version.Visible = True

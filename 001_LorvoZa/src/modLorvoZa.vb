@@ -37,11 +37,11 @@ Module modLorvoZa
                 Dim tblMYOBtable As USDBTransfer.Tables.MYOB.MYOB_Table = Nothing
 
                 Dim dt As DataTable = LoadFileIntoDataTable(sFilename)
-                prgProgressBar.Maximum = dt.Rows.Count
 
                 If IsNothing(dt) Then
                     Return False
                 End If
+                prgProgressBar.Maximum = dt.Rows.Count
                 Dim bSaved As Boolean = True
 
                 Dim bSkip As Boolean
@@ -221,7 +221,8 @@ Module modLorvoZa
 
 
         Catch ex As Exception
-            ' Any exception ends the import with False and shows no message.
+            ' Any exception ends the import with False, after showing its message.
+            MsgBox("Error: " & ex.Message)
             Return False
         End Try
 
@@ -240,6 +241,7 @@ Module modLorvoZa
                 For i As Integer = 1 To ColumnTitles.Count
                     ColumnTitles(i - 1) = "Column " & i & "(" & ColumnTitles(i - 1) & ")"
                 Next
+                sr.Close()
                 sr = New System.IO.StreamReader(File)
             End If
 
@@ -277,6 +279,7 @@ Module modLorvoZa
             ' fields leaves the remaining columns DBNull, and ImportFile skips such rows. A
             ' trailing newline yields one such row. More fields than columns makes Rows.Add throw.
             Dim AllData As String() = sr.ReadToEnd().Split(New String() {System.Environment.NewLine}, StringSplitOptions.None)
+            sr.Close()
 
             For Each sr_row As String In AllData
                 Dim sTempRow As String() = sr_row.Split(delimiter.ToCharArray)

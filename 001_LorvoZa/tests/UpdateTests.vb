@@ -89,11 +89,11 @@ Public Class UpdateTests
     End Sub
 
     <Test>
-    Public Sub ServerDown_DialogStaysOnCheckingAndCloses()
+    Public Sub ServerDown_DialogSaysWhyAndCloses()
         Environment.SetEnvironmentVariable("USDBTRANSFER_UPDATE_URL", FreeAddress())
         Dim u As New frmUpdate
         WithDialogs(Sub() u.ShowDialog(), AddressOf ReadWhenChecked)
-        Assert.That(sStatus, [Is].EqualTo("Checking server for latest version....please wait"))
+        Assert.That(sStatus, Does.StartWith("Unable to check for updates, "))
         Assert.That(bUpdateEnabled, [Is].False)
     End Sub
 
