@@ -234,9 +234,9 @@ IESTARTPOINT:
                             Try
                                 current_item = lstChkBox.Items.Item(intCount)
                                 If InStr(strList, "," & current_item.value & ",", CompareMethod.Text) > 0 Then
-                                    current_item.checked = True
+                                    lstChkBox.SetItemChecked(intCount, True)
                                 Else
-                                    current_item.checked = False
+                                    lstChkBox.SetItemChecked(intCount, False)
                                 End If
                             Catch
                             End Try

@@ -167,6 +167,22 @@ Public Class FormTests
     End Sub
 
     <Test>
+    Public Sub Options_CheckedListShowsSavedChecksAndKeepsThem()
+        clCommon.SaveReg(PROFILE & "\MYOB", "import_types", "5,68")
+        Dim o As New frmOptions With {.strEnabledPages = "MYOB;LOG;"}
+        Dim list As New CheckedListBox With {.Name = "import_types"}
+        list.Items.AddRange({New PrisaVel.ComboItem With {.name = "Accounts", .value = "5"}, New PrisaVel.ComboItem With {.name = "Items", .value = "28"}, New PrisaVel.ComboItem With {.name = "Journals", .value = "68"}})
+        o.tabMYOB.Controls.Add(list)
+        Dim sShown As String = Nothing
+        WithDialogs(Sub() o.ShowDialog(), Answer(Function(d)
+            sShown = String.Join(",", list.CheckedIndices.Cast(Of Integer))
+            Return Press(d, "OK")
+        End Function))
+        Assert.That(sShown, [Is].EqualTo("0,2"))
+        Assert.That(clCommon.GetReg(PROFILE & "\MYOB", "import_types"), [Is].EqualTo("5,68"))
+    End Sub
+
+    <Test>
     Public Sub OptionsBrowseButtons_FillTheirTextBoxes()
         Dim o As New frmOptions
         Dim sData As String = NewFile("company.myo"), sExe As String = NewFile("myob.exe")
