@@ -125,9 +125,9 @@ Public Class clsPrisaVel
         Dim sVendor As String = My.Application.Info.CompanyName
         Try
             Dim RegKey As Microsoft.Win32.RegistryKey = My.Computer.Registry.CurrentUser
-            RegKey = RegKey.OpenSubKey(_RegistryKey & "\Software\" & sVendor & "\" & sApp & "\" & strProperty, True)
+            RegKey = RegKey.OpenSubKey("Software\" & sVendor & "\" & sApp & "\" & strKey, True)
             If RegKey IsNot Nothing Then
-                RegKey.DeleteSubKey(strProperty)
+                RegKey.DeleteValue(strProperty)
                 Return True
             End If
             Return True
@@ -204,7 +204,7 @@ Public Class clsPrisaVel
             sValue = objSourceSubKey.GetValue(sSourceSubValue)
 
             objDestSubKey = vRegKey.OpenSubKey("Software\" & sVendor & "\" & sApp & "\" & sDestSubKey, True)
-            objDestSubKey.SetValue(sDestSubValue, sValue.ToString)
+            objDestSubKey.SetValue(sDestSubValue, sValue, objSourceSubKey.GetValueKind(sSourceSubValue))
             objSourceSubKey.DeleteValue(sSourceSubValue)
             Return True
         Catch ex As Exception
@@ -358,7 +358,7 @@ Public Class clsPrisaVel
                     .SelectedIndex = .Items.Count - 1
                 End If
             Next
-            If DefaultSelection = "" Then
+            If DefaultSelection = "" And .Items.Count > 0 Then
                 .SelectedIndex = 0
             End If
         End With
@@ -391,7 +391,7 @@ Public Class clsPrisaVel
                     .SelectedIndex = .Items.Count - 1
                 End If
             Next
-            If DefaultSelection = "" Then
+            If DefaultSelection = "" And .Items.Count > 0 Then
                 .SelectedIndex = 0
             End If
         End With
@@ -450,7 +450,7 @@ Public Class clsPrisaVel
                     .SelectedIndex = .Items.Count - 1
                 End If
             Next
-            If DefaultSelection = "" Then
+            If DefaultSelection = "" And .Items.Count > 0 Then
                 .SelectedIndex = 0
             End If
         End With
@@ -601,9 +601,6 @@ Public Class clsPrisaVel
     Public Function FromUnixTime(ByVal STime As Long) As Date
         Dim DT As Date
         Try
-            While STime > 1500000000
-                STime -= 100000000
-            End While
             DT = DateAdd(DateInterval.Second, STime, DateTime.Parse("1970-01-01 00:00:00"))
             Return DT
         Catch ex As Exception

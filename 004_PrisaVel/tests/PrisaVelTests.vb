@@ -53,6 +53,8 @@ Public Class PrisaVelTests
         Assert.AreEqual("2", pv.GetReg("PrisaVelTests\Profiles\Shop\MYOB", "delimiter", "1"))
         Assert.AreEqual("1", pv.GetReg("PrisaVelTests\Profiles\Shop\MYOB", "firstrow", "1"))
         Assert.AreEqual("x", pv.GetReg("PrisaVelTests\Profiles\None", "delimiter", "x"))
+        Assert.IsTrue(pv.DeleteReg("PrisaVelTests\Profiles\Shop\MYOB", "delimiter"))
+        Assert.AreEqual("1", pv.GetReg("PrisaVelTests\Profiles\Shop\MYOB", "delimiter", "1"))
     End Sub
 
     <Test>
@@ -74,6 +76,11 @@ Public Class PrisaVelTests
         Assert.AreEqual("Seven", cb.Text)
         Assert.AreEqual("5", cb.Items(0).id)
         Assert.IsFalse(rs.EOF, "the recordset is left at its first record")
+
+        ' Empty sources leave the combo empty, with nothing to select.
+        pv.LoadComboItemsFromDataTable(cb, Table())
+        pv.LoadComboItemsFromArray(cb, {})
+        Assert.AreEqual(-1, cb.SelectedIndex)
     End Sub
 
     <Test>
@@ -85,6 +92,8 @@ Public Class PrisaVelTests
 
         pv.LoadListItemsFromDataTable(lb, Table({3, "Three"}), UnselectedValue:="(any)")
         Assert.AreEqual("(any),Three", Names(lb.Items))
+        pv.LoadListItemsFromDataTable(lb, Table())
+        Assert.AreEqual(0, lb.Items.Count)
 
         Dim lv As New ListView
         pv.LoadListViewItems(lv, New ADODB.Recordset(Table({1, "One"}, {2, "Two"}, {3, "Three"})))
@@ -187,6 +196,8 @@ Public Class PrisaVelTests
         Dim d As New Date(2015, 6, 1, 12, 0, 0)
         Assert.AreEqual(1433160000L, pv.ToUnixTime(d))
         Assert.AreEqual(d, pv.FromUnixTime(1433160000L))
+        Dim recent As New Date(2026, 12, 16, 9, 30, 0)
+        Assert.AreEqual(recent, pv.FromUnixTime(pv.ToUnixTime(recent)))
     End Sub
 
     <Test>
