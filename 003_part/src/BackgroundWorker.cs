@@ -115,8 +115,8 @@ internal sealed class BackgroundWorker : IDisposable
 
     /// <summary>
     /// Moves the running thread to the close queue and clears it, so Start can launch a new worker
-    /// at once. Returns false when nothing was running. Only one closer thread runs; a live closer
-    /// picks up the new entry.
+    /// at once. Returns false when nothing was running. Only one closer thread runs; a closer that
+    /// has not yet found the queue empty picks up the new entry, since both happen under the lock.
     /// </summary>
     public bool StopThread(bool abortWithRestart)
     {
@@ -130,27 +130,37 @@ internal sealed class BackgroundWorker : IDisposable
         {
             _blocksList.Add(new PendingThread(_threadBlock1, abortWithRestart));
             _threadBlock1 = null;
-        }
 
-        if (IsThreadAlive(_threadBlock2))
-        {
-            return true;
-        }
-
-        _threadBlock2 = new Thread(() =>
-        {
-            while (_blocksList.Count > 0)
+            if (IsThreadAlive(_threadBlock2))
             {
-                if (!PerformClose(_blocksList[0])) continue;
-                lock (_blocksList)
-                {
-                    _blocksList.RemoveAt(0);
-                }
+                return true;
             }
-        })
-                            {IsBackground = true};
 
-        _threadBlock2.Start();
+            _threadBlock2 = new Thread(() =>
+            {
+                for (;;)
+                {
+                    PendingThread item;
+                    lock (_blocksList)
+                    {
+                        if (_blocksList.Count == 0)
+                        {
+                            _threadBlock2 = null;
+                            return;
+                        }
+                        item = _blocksList[0];
+                    }
+                    if (!PerformClose(item)) continue;
+                    lock (_blocksList)
+                    {
+                        _blocksList.RemoveAt(0);
+                    }
+                }
+            })
+                                {IsBackground = true};
+
+            _threadBlock2.Start();
+        }
         return true;
     }
 
@@ -167,7 +177,7 @@ internal sealed class BackgroundWorker : IDisposable
         _threadBlock1 = new Thread(threadParams)
                             {
                                 CurrentCulture = Thread.CurrentThread.CurrentCulture,
-                                CurrentUICulture = Thread.CurrentThread.CurrentCulture,
+                                CurrentUICulture = Thread.CurrentThread.CurrentUICulture,
                                 IsBackground = true
                             };
 
